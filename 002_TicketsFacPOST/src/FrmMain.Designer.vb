@@ -156,6 +156,7 @@ Partial Class FrmMain
         Me.ChkTesting.TabIndex = 44
         Me.ChkTesting.Text = "Testing"
         Me.ChkTesting.UseVisualStyleBackColor = True
+        Me.ChkTesting.Visible = False
         '
         'BtnSendFile
         '
