@@ -10,7 +10,7 @@ Imports System.Reflection
 ''' The stand-ins are started by tests/run.sh.
 ''' </summary>
 Public Module TestKit
-    Private ReadOnly shippedIni As String = File.ReadAllText(mPathINIFile)
+    Private ReadOnly shippedIni As String = File.ReadAllText(mPathAppDocs + "TicketsPOST.shipped.ini")
 
     Public Sub Fresh()
         File.WriteAllText(mPathINIFile, shippedIni)

@@ -198,8 +198,8 @@ Public Class FrmMain
                     cmd.Parameters("@foliosenviados").Value = foliosenviados
                     cmd.Parameters.Add("@codigorespuesta", DbType.Int32)
                     cmd.Parameters("@codigorespuesta").Value = codigorespuesta
-                    cmd.Parameters.Add("@obtenerUltimoFolio", DbType.Int32)
-                    cmd.Parameters("@obtenerUltimoFolio").Value = obtenerultimofolio
+                    cmd.Parameters.Add("@obtenerultimofolio", DbType.Int32)
+                    cmd.Parameters("@obtenerultimofolio").Value = obtenerultimofolio
                     cmd.Parameters.Add("@token", DbType.String)
                     cmd.Parameters("@token").Value = token
                     cmd.Parameters.Add("@folioprimerofacturado", DbType.Int32)
