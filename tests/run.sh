@@ -9,5 +9,5 @@ python3 stubs/sqlserver.py 14330 "$pdv/pdv.sqlite" &
 sql=$!
 python3 stubs/invoicing.py 80 tickets-token tickets-testing-token &
 invoicing=$!
-trap 'kill $sql $invoicing; rm -rf "$pdv"' EXIT
+trap 'kill $sql $invoicing 2>/dev/null; rm -rf "$pdv"' EXIT
 xvfb-run -a dotnet test tests "$@"

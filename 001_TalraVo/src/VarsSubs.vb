@@ -51,28 +51,26 @@ Public Module VarsSubs
     End Function
 
     Public Function SaveIniFile(path As String) As Boolean
-        Try
-            Dim ini As Dictionary(Of String, String) = ReadIniSection(path)
-            ini("Instancia") = mStrPdvSvrSQL
-            ini("UriInsertarFactura") = mStrUriInsertarFactura
-            ini("Token") = mStrTokenTickets
-            ini("Debug") = mBolDebug.ToString
-            WriteIniSection(path, ini)
-            Return True
-        Catch ex As Exception
-            WriteActivityLog("SaveIniFile " + path, 2, ex)
-            Return False
-        End Try
+        Return UpdateIniFile(path, "Instancia", mStrPdvSvrSQL, "UriInsertarFactura", mStrUriInsertarFactura, "Token", mStrTokenTickets, "Debug", mBolDebug.ToString)
     End Function
 
     Public Function SaveDebugIniFile(path As String) As Boolean
+        Return UpdateIniFile(path, "Debug", If(mBolTesting, "1", "0"))
+    End Function
+
+    ''' <summary>Sets the keys given as name, value, name, value... in the INI's section, keeping the others.</summary>
+    Private Function UpdateIniFile(path As String, ParamArray namesAndValues() As String) As Boolean
         Try
             Dim ini As Dictionary(Of String, String) = ReadIniSection(path)
-            ini("Debug") = If(mBolTesting, "1", "0")
-            WriteIniSection(path, ini)
+            For i As Integer = 0 To namesAndValues.Length - 1 Step 2
+                ini(namesAndValues(i)) = namesAndValues(i + 1)
+            Next
+            Dim lines As New List(Of String) From {"[" + RunningSystem + "]"}
+            lines.AddRange(ini.Select(Function(kv) kv.Key + "=" + kv.Value))
+            File.WriteAllLines(path, lines)
             Return True
         Catch ex As Exception
-            WriteActivityLog("SaveDebugIniFile " + path, 2, ex)
+            WriteActivityLog("Saving " + path, 2, ex)
             Return False
         End Try
     End Function
@@ -92,14 +90,6 @@ Public Module VarsSubs
         If ini Is Nothing Then Throw New InvalidDataException("No section [" + RunningSystem + "] in " + path)
         Return ini
     End Function
-
-    Private Sub WriteIniSection(path As String, ini As Dictionary(Of String, String))
-        Dim lines As New List(Of String) From {"[" + RunningSystem + "]"}
-        For Each kv In ini
-            lines.Add(kv.Key + "=" + kv.Value)
-        Next
-        File.WriteAllLines(path, lines)
-    End Sub
 
     ''' <summary>Creates the local database from the schema script beside the program when it is missing.</summary>
     Private Sub CreateSQLiteDatabase()
