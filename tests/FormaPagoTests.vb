@@ -16,7 +16,7 @@ Public Class FormaPagoTests
     End Sub
 
     Private Function Mappings() As String()
-        Return LocalQuery("SELECT plu, noml, formaPago, descripcion FROM formaspago ORDER BY plu").Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).ToArray()
+        Return Rows("SELECT plu, noml, formaPago, descripcion FROM formaspago ORDER BY plu")
     End Function
 
     <Fact>

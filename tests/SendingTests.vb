@@ -22,10 +22,6 @@ Public Class SendingTests
         Return Directory.GetFiles(mPathAppDocs + "Data", pattern, SearchOption.AllDirectories)
     End Function
 
-    Private Shared Function Rows(sql As String) As String()
-        Return LocalQuery(sql).Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).ToArray()
-    End Function
-
     <Fact>
     Public Sub GenerateAndSendRecordsWhatWasInvoicedAndSendsNoFolioTwice()
         Dim day As Date = Date.Today.AddDays(-10)
@@ -57,7 +53,7 @@ Public Class SendingTests
         Using frm As New FrmMain
             frm.Show()
             DismissingDialogs(Sub() Find(Of Button)(frm, "BtnSendFile").PerformClick())
-            Dim dialog As OpenFileDialog = frm.GetType().GetField("_OFDList", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(frm)
+            Dim dialog As OpenFileDialog = GetField(frm, "_OFDList")
             dialog.FileName = file
             Invoke(frm, "OFDList_FileOk", dialog, New CancelEventArgs)
             Assert.Matches("^POSTED .*tickets_20261102_chosen_sent.json", Find(Of TextBox)(frm, "TxbTask").Text)
@@ -111,7 +107,7 @@ Public Class SendingTests
             Dim sent As String = DataFiles("*_sent.json").Single()
             Dim reply As String = DataFiles("r-*.json").Single()
             LocalQuery("DELETE FROM envios; DELETE FROM folios")
-            Dim dialog As OpenFileDialog = frm.GetType().GetField("_OFDList", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(frm)
+            Dim dialog As OpenFileDialog = GetField(frm, "_OFDList")
             DismissingDialogs(Sub() Invoke(frm, "Button2_Click", frm, EventArgs.Empty))
             dialog.FileName = sent
             DismissingDialogs(Sub() Invoke(frm, "OFDList_FileOk", dialog, New CancelEventArgs))

@@ -30,9 +30,9 @@ Public Module TestKit
         Return target.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).Invoke(target, args)
     End Function
 
-    Public Sub SetField(target As Object, name As String, value As Object)
-        target.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(target, value)
-    End Sub
+    Public Function GetField(target As Object, name As String) As Object
+        Return target.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(target)
+    End Function
 
     ''' <summary>Runs the action while any message box or file dialog it opens is closed; returns how many were.</summary>
     Public Function DismissingDialogs(action As Action) As Integer
@@ -60,6 +60,11 @@ Public Module TestKit
             End Using
         End Using
     End Sub
+
+    ''' <summary>The rows of a local query, each as its values joined by "|".</summary>
+    Public Function Rows(sql As String) As String()
+        Return LocalQuery(sql).Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).ToArray()
+    End Function
 
     Public Function LocalQuery(sql As String) As DataTable
         Dim dt As New DataTable
