@@ -5,7 +5,7 @@ Imports System.Reflection
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' What the tests share: a fresh INI and local database for each test, the point-of-sale rows put
+''' What the tests share: a fresh INI, local database and task store for each test, the point-of-sale rows put
 ''' in the SQL Server stand-in, and reaching the forms' controls and handlers as a user's clicks do.
 ''' The stand-ins are started by tests/run.sh.
 ''' </summary>
@@ -17,6 +17,7 @@ Public Module TestKit
         mBolTesting = False
         SQLiteConnection.ClearAllPools()
         File.Delete(mPathAppDocs + "TicketsPOST.db")
+        File.Delete(mPathAppDocs + "Microsoft.Win32.TaskScheduler.tasks")
         If Directory.Exists(mPathAppDocs + "Data") Then Directory.Delete(mPathAppDocs + "Data", True)
         ReadIniFile(mPathINIFile, False)
     End Sub

@@ -1,8 +1,10 @@
 ' STAND-IN: the Windows Task Scheduler, for machines that are not Windows.
 ' The TaskScheduler package wraps the Windows Task Scheduler service, which Mono does not have
 ' (its TaskService throws a TypeInitializationException there). This stand-in keeps the tasks
-' registered through it in memory for the life of the process, and holds only the members that
-' FrmMain calls. On Windows the program references the real package instead.
+' registered through it in the file Microsoft.Win32.TaskScheduler.tasks beside its own dll, a line
+' a task (name, trigger's start and days, action's path and arguments), so that a later start of the
+' program lists them again. It holds only the members that FrmMain calls. On Windows the program
+' references the real package instead.
 Namespace Microsoft.Win32.TaskScheduler
 
     Public Enum TaskRunLevel
@@ -11,7 +13,19 @@ Namespace Microsoft.Win32.TaskScheduler
     End Enum
 
     Public Class TaskService
-        Private Shared ReadOnly registered As New TaskFolder
+        Private ReadOnly registered As New TaskFolder
+
+        ''' <summary>Reads the tasks registered so far from the store.</summary>
+        Public Sub New()
+            If Not IO.File.Exists(TaskFolder.StorePath) Then Return
+            For Each line As String In IO.File.ReadAllLines(TaskFolder.StorePath)
+                Dim f() As String = line.Split(ControlChars.Tab)
+                Dim definition As New TaskDefinition
+                definition.Triggers.Add(New DailyTrigger With {.StartBoundary = DateTime.Parse(f(1), Globalization.CultureInfo.InvariantCulture), .DaysInterval = Short.Parse(f(2))})
+                definition.Actions.Add(New ExecAction(f(3), f(4), Nothing))
+                registered.Tasks.Add(New Task(f(0), definition))
+            Next
+        End Sub
 
         Public ReadOnly Property RootFolder As TaskFolder
             Get
@@ -34,16 +48,17 @@ Namespace Microsoft.Win32.TaskScheduler
     End Class
 
     Public Class TaskFolder
+        Friend Shared ReadOnly StorePath As String = IO.Path.ChangeExtension(GetType(TaskFolder).Assembly.Location, ".tasks")
         Public ReadOnly Property Tasks As New List(Of Task)
 
-        ''' <summary>Registers the definition under the name, replacing a task of the same name.</summary>
+        ''' <summary>Registers the definition under the name, replacing a task of the same name, and saves the folder's tasks.</summary>
         Public Function RegisterTaskDefinition(name As String, definition As TaskDefinition) As Task
-            SyncLock Tasks
-                Tasks.RemoveAll(Function(t) t.Name.Equals(name, StringComparison.OrdinalIgnoreCase))
-                Dim registeredTask As New Task(name, definition)
-                Tasks.Add(registeredTask)
-                Return registeredTask
-            End SyncLock
+            Tasks.RemoveAll(Function(t) t.Name.Equals(name, StringComparison.OrdinalIgnoreCase))
+            Dim registeredTask As New Task(name, definition)
+            Tasks.Add(registeredTask)
+            IO.File.WriteAllLines(StorePath, Tasks.Select(Function(t) String.Join(ControlChars.Tab, t.Name, t.Definition.Triggers(0).StartBoundary.ToString("s"),
+                CType(t.Definition.Triggers(0), DailyTrigger).DaysInterval, t.Definition.Actions(0).Path, t.Definition.Actions(0).Arguments)))
+            Return registeredTask
         End Function
     End Class
 
