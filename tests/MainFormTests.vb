@@ -62,15 +62,15 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub CrearTareaRegistersTheDailyTask()
-        Dim tomorrow As String = Date.Today.AddDays(1).ToString("yyyy-MM-dd")
+        Dim trigger As String = "Datos de tarea programada: ( At 07:00 every 1 day(s), starting " & Date.Today.AddDays(1).ToString("yyyy-MM-dd") & " )"
         Using frm As New FrmMain
             frm.Show()
             Find(Of Button)(frm, "BtnCrear").PerformClick()
-            Assert.Equal("Datos de tarea programada: ( At 07:00 every 1 day(s), starting " & tomorrow & " )", Find(Of TextBox)(frm, "TxbTask").Text)
+            Assert.Equal(trigger, Find(Of TextBox)(frm, "TxbTask").Text)
         End Using
         Using frm As New FrmMain
             frm.Show()
-            Assert.EndsWith(vbNewLine & "Datos de tarea programada: ( At 07:00 every 1 day(s), starting " & tomorrow & " )", Find(Of TextBox)(frm, "TxbTask").Text)
+            Assert.EndsWith(vbNewLine & trigger, Find(Of TextBox)(frm, "TxbTask").Text)
         End Using
         Dim task As Task = New TaskService().GetFolder("\").Tasks.Single(Function(t) t.Name = "TicketsPOST")
         Assert.Equal("/post", task.Definition.Actions(0).Arguments)
