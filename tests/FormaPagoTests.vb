@@ -30,7 +30,9 @@ Public Class FormaPagoTests
             Assert.Equal({"90001|EFECTIVO", "90002|TARJETA"}, dtTicketsPlu.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
             Assert.Equal(22, catalogo.Rows.Count)
 
-            Choose(plus, 1)
+            ' A click right after the load: the grid takes the focus and raises RowEnter before it selects the row.
+            plus.Focus()
+            Invoke(frm, "DGVPlus_RowEnter", plus, New DataGridViewCellEventArgs(0, 1))
             Choose(catalogo, 3)
             Find(Of Button)(frm, "BtnAdd").PerformClick()
             Assert.Equal({"90002|TARJETA|04|Tarjeta de credito"}, Mappings())

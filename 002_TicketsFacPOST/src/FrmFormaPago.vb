@@ -174,9 +174,9 @@ Public Class FrmFormaPago
     Private Sub DGVPlus_RowEnter(sender As Object, e As DataGridViewCellEventArgs) Handles DGVPlus.RowEnter
         a1 = String.Empty
         a2 = String.Empty
-        ' While ClearSelection leaves no selected row, the values stay empty and the buttons do
-        ' nothing.
-        If DGVPlus.SelectedRows.Count = 0 Then Exit Sub
+        ' While ClearSelection leaves no selected row, a row made current by binding stays unchosen;
+        ' a click or key on the focused grid chooses it, as RowEnter comes before the selection.
+        If DGVPlus.SelectedRows.Count = 0 AndAlso Not DGVPlus.Focused Then Exit Sub
         If Not e.RowIndex >= 0 Then Exit Sub
         a1 = DGVPlus.Rows(e.RowIndex).Cells(0).Value
         a2 = DGVPlus.Rows(e.RowIndex).Cells(1).Value
@@ -185,7 +185,7 @@ Public Class FrmFormaPago
     Private Sub DGVCMetPag_RowEnter(sender As Object, e As DataGridViewCellEventArgs) Handles DGVCMetPag.RowEnter
         b1 = String.Empty
         b2 = String.Empty
-        If DGVCMetPag.SelectedRows.Count = 0 Then Exit Sub
+        If DGVCMetPag.SelectedRows.Count = 0 AndAlso Not DGVCMetPag.Focused Then Exit Sub
         If Not e.RowIndex >= 0 Then Exit Sub
         ' SELECT * is used, so code and description are taken as the first two columns of
         ' c_FormaPago.
@@ -198,7 +198,7 @@ Public Class FrmFormaPago
         c2 = String.Empty
         c3 = String.Empty
         c4 = String.Empty
-        If DGVFormaPag.SelectedRows.Count = 0 Then Exit Sub
+        If DGVFormaPag.SelectedRows.Count = 0 AndAlso Not DGVFormaPag.Focused Then Exit Sub
         If Not e.RowIndex >= 0 Then Exit Sub
         ' Cell order follows the formaspago column order used by the insert.
         c1 = DGVFormaPag.Rows(e.RowIndex).Cells(0).Value
