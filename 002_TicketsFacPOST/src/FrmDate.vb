@@ -8,8 +8,8 @@ Public Class FrmDate
         ' mDate.
         DTP1.MaxDate = Date.Now.AddDays(-1)
         DTP1.Select()
-        ' Alt+Down opens the calendar straight away; it needs the focus set just above.
-        SendKeys.Send("%{DOWN}")
+        ' Alt+Down opens the calendar once the form is shown and active; it needs the focus set just above.
+        BeginInvoke(Sub() SendKeys.Send("%{DOWN}"))
     End Sub
 
     Private Sub BtnRead_Click(sender As Object, e As EventArgs) Handles BtnRead.Click
