@@ -427,6 +427,8 @@ Public Class FrmMain
                 End If
                 'Save responses to json file
                 Dim vNewFilenameResponse As String = strDirectory + "\r-" + filenameNoExt + "_" + CInt(response.StatusCode).ToString + "_" + Date.Now.ToString("yyyyMMddHHmmss") + ".json"
+                response.Dispose()
+                client.Dispose()
                 Try
                     File.WriteAllText(vNewFilenameResponse, strJson, System.Text.Encoding.UTF8)
                 Catch ex As Exception
@@ -554,6 +556,8 @@ Public Class FrmMain
                     respuesta = "POSTED obtenerUltimoFolio" + " - " + strJson
 
                     WriteActivityLog(respuesta, 0, Nothing)
+                    response.Dispose()
+                    client.Dispose()
                     Return True.ToString + "," + ls_folioactual.ToString + "," + ls_foliosiguiente.ToString
                 Else
                     Dim bytes As Byte() = response.Content.ReadAsByteArrayAsync().Result
@@ -562,6 +566,8 @@ Public Class FrmMain
                         CInt(response.StatusCode).ToString + " - " + response.StatusCode.ToString() + vbNewLine + vbNewLine +
                         response.RequestMessage.ToString()
                     WriteActivityLog(respuesta, 2, Nothing)
+                    response.Dispose()
+                    client.Dispose()
                 End If
 
             Catch ex As Exception
