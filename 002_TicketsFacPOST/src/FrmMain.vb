@@ -29,7 +29,7 @@ Public Class FrmMain
     Dim jsonToSend As String
     Dim dtFechaVenta
 
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub FrmMain_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Button1.Visible = False
         Button2.Visible = False
         VarsSubs.RunningSystem = "Tickets"
@@ -600,7 +600,7 @@ Public Class FrmMain
         End If
     End Sub
 
-    Private Sub CheckBox1_CheckedChanged(sender As Object, e As EventArgs) Handles ChkTesting.CheckedChanged
+    Private Sub ChkTesting_CheckedChanged(sender As Object, e As EventArgs) Handles ChkTesting.CheckedChanged
 
         mBolTesting = ChkTesting.Checked
         SaveDebugIniFile(mPathINIFile)
