@@ -47,7 +47,7 @@ Public Class FormaPagoTests
             Assert.Equal({"90001|EFECTIVO|01|Efectivo", "90002|TARJETA|28|Tarjeta de debito"}, Mappings())
 
             Choose(formas, 1)
-            Find(Of Button)(frm, "Button1").PerformClick()
+            Find(Of Button)(frm, "BtnDelete").PerformClick()
             Assert.Equal({"90001|EFECTIVO|01|Efectivo"}, Mappings())
             Assert.Equal(1, formas.Rows.Count)
         End Using
@@ -61,7 +61,7 @@ Public Class FormaPagoTests
             Choose(Find(Of DataGridView)(frm, "DGVPlus"), 1)
             Assert.Equal(0, DismissingDialogs(Sub()
                                                   Find(Of Button)(frm, "BtnAdd").PerformClick()
-                                                  Find(Of Button)(frm, "Button1").PerformClick()
+                                                  Find(Of Button)(frm, "BtnDelete").PerformClick()
                                               End Sub))
             Assert.Equal({"90001|EFECTIVO|01|Efectivo"}, Mappings())
         End Using

@@ -53,9 +53,9 @@ Public Class MainFormTests
             frm.Show()
             Dim token As TextBox = Find(Of TextBox)(frm, "TxbToken")
             Assert.True(token.UseSystemPasswordChar)
-            Invoke(frm, "Label4_Click", frm, EventArgs.Empty)
+            Invoke(frm, "LblToken_Click", frm, EventArgs.Empty)
             Assert.False(token.UseSystemPasswordChar)
-            Invoke(frm, "Label4_Click", frm, EventArgs.Empty)
+            Invoke(frm, "LblToken_Click", frm, EventArgs.Empty)
             Assert.True(token.UseSystemPasswordChar)
         End Using
     End Sub
@@ -83,7 +83,7 @@ Public Class MainFormTests
             frm.Show()
             Dim testing As CheckBox = Find(Of CheckBox)(frm, "ChkTesting")
             Assert.False(testing.Visible)
-            Invoke(frm, "Label2_DoubleClick", frm, EventArgs.Empty)
+            Invoke(frm, "LblInstancia_DoubleClick", frm, EventArgs.Empty)
             Assert.True(testing.Visible)
             testing.Checked = True
             Assert.True(mBolTesting)

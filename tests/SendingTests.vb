@@ -85,7 +85,7 @@ Public Class SendingTests
     Public Sub LastFolioAnswersTheServiceOrWhyNot()
         Using frm As New FrmMain
             frm.Show()
-            Invoke(frm, "Button1_Click", frm, EventArgs.Empty)
+            Invoke(frm, "BtnUltimoFolio_Click", frm, EventArgs.Empty)
             Dim answer() As String = Find(Of TextBox)(frm, "TxbTask").Text.Split(","c)
             Assert.Equal("True", answer(0))
             Assert.Equal(CInt(answer(1)) + 1, CInt(answer(2)))
@@ -108,7 +108,7 @@ Public Class SendingTests
             Dim reply As String = DataFiles("r-*.json").Single()
             LocalQuery("DELETE FROM envios; DELETE FROM folios")
             Dim dialog As OpenFileDialog = GetField(frm, "_OFDList")
-            DismissingDialogs(Sub() Invoke(frm, "Button2_Click", frm, EventArgs.Empty))
+            DismissingDialogs(Sub() Invoke(frm, "BtnLeerResp_Click", frm, EventArgs.Empty))
             dialog.FileName = sent
             DismissingDialogs(Sub() Invoke(frm, "OFDList_FileOk", dialog, New CancelEventArgs))
             dialog.FileName = reply

@@ -26,7 +26,7 @@ Partial Class FrmFormaPago
         Me.DGVCMetPag = New System.Windows.Forms.DataGridView()
         Me.DGVFormaPag = New System.Windows.Forms.DataGridView()
         Me.BtnAdd = New System.Windows.Forms.Button()
-        Me.Button1 = New System.Windows.Forms.Button()
+        Me.BtnDelete = New System.Windows.Forms.Button()
         Me.lb1 = New System.Windows.Forms.Label()
         Me.lb2 = New System.Windows.Forms.Label()
         Me.lb3 = New System.Windows.Forms.Label()
@@ -68,14 +68,14 @@ Partial Class FrmFormaPago
         Me.BtnAdd.Text = "Agregar -->"
         Me.BtnAdd.UseVisualStyleBackColor = True
         '
-        'Button1
+        'BtnDelete
         '
-        Me.Button1.Location = New System.Drawing.Point(566, 149)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(86, 23)
-        Me.Button1.TabIndex = 1
-        Me.Button1.Text = "<-- Borrar"
-        Me.Button1.UseVisualStyleBackColor = True
+        Me.BtnDelete.Location = New System.Drawing.Point(566, 149)
+        Me.BtnDelete.Name = "BtnDelete"
+        Me.BtnDelete.Size = New System.Drawing.Size(86, 23)
+        Me.BtnDelete.TabIndex = 1
+        Me.BtnDelete.Text = "<-- Borrar"
+        Me.BtnDelete.UseVisualStyleBackColor = True
         '
         'lb1
         '
@@ -109,7 +109,7 @@ Partial Class FrmFormaPago
         Me.Controls.Add(Me.lb3)
         Me.Controls.Add(Me.lb2)
         Me.Controls.Add(Me.lb1)
-        Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.BtnDelete)
         Me.Controls.Add(Me.BtnAdd)
         Me.Controls.Add(Me.DGVFormaPag)
         Me.Controls.Add(Me.DGVCMetPag)
@@ -133,7 +133,7 @@ Partial Class FrmFormaPago
     Friend WithEvents DGVCMetPag As DataGridView
     Friend WithEvents DGVFormaPag As DataGridView
     Friend WithEvents BtnAdd As Button
-    Friend WithEvents Button1 As Button
+    Friend WithEvents BtnDelete As Button
     Friend WithEvents lb1 As Label
     Friend WithEvents lb2 As Label
     Friend WithEvents lb3 As Label

@@ -207,7 +207,7 @@ Public Class FrmFormaPago
         c4 = DGVFormaPag.Rows(e.RowIndex).Cells(3).Value
     End Sub
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
+    Private Sub BtnDelete_Click(sender As Object, e As EventArgs) Handles BtnDelete.Click
         Try
             If String.IsNullOrEmpty(c1) Then Exit Sub
             ' Removes every mapping with this plu, not just the selected row.

@@ -22,20 +22,20 @@ Partial Class FrmMain
     'No lo modifique con el editor de código.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.Label2 = New System.Windows.Forms.Label()
+        Me.LblInstancia = New System.Windows.Forms.Label()
         Me.TxbSvrSql = New System.Windows.Forms.TextBox()
-        Me.Label3 = New System.Windows.Forms.Label()
+        Me.LblUri = New System.Windows.Forms.Label()
         Me.TxbUri = New System.Windows.Forms.TextBox()
-        Me.Label4 = New System.Windows.Forms.Label()
+        Me.LblToken = New System.Windows.Forms.Label()
         Me.TxbToken = New System.Windows.Forms.TextBox()
         Me.BtnSave = New System.Windows.Forms.Button()
         Me.GroupBox10 = New System.Windows.Forms.GroupBox()
-        Me.Button2 = New System.Windows.Forms.Button()
-        Me.Button1 = New System.Windows.Forms.Button()
+        Me.BtnLeerResp = New System.Windows.Forms.Button()
+        Me.BtnUltimoFolio = New System.Windows.Forms.Button()
         Me.ChkTesting = New System.Windows.Forms.CheckBox()
         Me.BtnSendFile = New System.Windows.Forms.Button()
         Me.BtnFormaPago = New System.Windows.Forms.Button()
-        Me.Label5 = New System.Windows.Forms.Label()
+        Me.LblFechaVenta = New System.Windows.Forms.Label()
         Me.DtpSale = New System.Windows.Forms.DateTimePicker()
         Me.BtnSend = New System.Windows.Forms.Button()
         Me.TxbTask = New System.Windows.Forms.TextBox()
@@ -45,14 +45,14 @@ Partial Class FrmMain
         Me.GroupBox10.SuspendLayout()
         Me.SuspendLayout()
         '
-        'Label2
+        'LblInstancia
         '
-        Me.Label2.AutoSize = True
-        Me.Label2.Location = New System.Drawing.Point(7, 16)
-        Me.Label2.Name = "Label2"
-        Me.Label2.Size = New System.Drawing.Size(67, 13)
-        Me.Label2.TabIndex = 3
-        Me.Label2.Text = "Instancia:"
+        Me.LblInstancia.AutoSize = True
+        Me.LblInstancia.Location = New System.Drawing.Point(7, 16)
+        Me.LblInstancia.Name = "LblInstancia"
+        Me.LblInstancia.Size = New System.Drawing.Size(67, 13)
+        Me.LblInstancia.TabIndex = 3
+        Me.LblInstancia.Text = "Instancia:"
         '
         'TxbSvrSql
         '
@@ -61,14 +61,14 @@ Partial Class FrmMain
         Me.TxbSvrSql.Size = New System.Drawing.Size(400, 20)
         Me.TxbSvrSql.TabIndex = 2
         '
-        'Label3
+        'LblUri
         '
-        Me.Label3.AutoSize = True
-        Me.Label3.Location = New System.Drawing.Point(42, 45)
-        Me.Label3.Name = "Label3"
-        Me.Label3.Size = New System.Drawing.Size(31, 13)
-        Me.Label3.TabIndex = 5
-        Me.Label3.Text = "URI:"
+        Me.LblUri.AutoSize = True
+        Me.LblUri.Location = New System.Drawing.Point(42, 45)
+        Me.LblUri.Name = "LblUri"
+        Me.LblUri.Size = New System.Drawing.Size(31, 13)
+        Me.LblUri.TabIndex = 5
+        Me.LblUri.Text = "URI:"
         '
         'TxbUri
         '
@@ -77,14 +77,14 @@ Partial Class FrmMain
         Me.TxbUri.Size = New System.Drawing.Size(400, 20)
         Me.TxbUri.TabIndex = 4
         '
-        'Label4
+        'LblToken
         '
-        Me.Label4.AutoSize = True
-        Me.Label4.Location = New System.Drawing.Point(30, 71)
-        Me.Label4.Name = "Label4"
-        Me.Label4.Size = New System.Drawing.Size(43, 13)
-        Me.Label4.TabIndex = 7
-        Me.Label4.Text = "Token:"
+        Me.LblToken.AutoSize = True
+        Me.LblToken.Location = New System.Drawing.Point(30, 71)
+        Me.LblToken.Name = "LblToken"
+        Me.LblToken.Size = New System.Drawing.Size(43, 13)
+        Me.LblToken.TabIndex = 7
+        Me.LblToken.Text = "Token:"
         '
         'TxbToken
         '
@@ -106,21 +106,21 @@ Partial Class FrmMain
         '
         'GroupBox10
         '
-        Me.GroupBox10.Controls.Add(Me.Button2)
-        Me.GroupBox10.Controls.Add(Me.Button1)
+        Me.GroupBox10.Controls.Add(Me.BtnLeerResp)
+        Me.GroupBox10.Controls.Add(Me.BtnUltimoFolio)
         Me.GroupBox10.Controls.Add(Me.ChkTesting)
         Me.GroupBox10.Controls.Add(Me.BtnSendFile)
         Me.GroupBox10.Controls.Add(Me.BtnFormaPago)
-        Me.GroupBox10.Controls.Add(Me.Label5)
+        Me.GroupBox10.Controls.Add(Me.LblFechaVenta)
         Me.GroupBox10.Controls.Add(Me.DtpSale)
         Me.GroupBox10.Controls.Add(Me.BtnSend)
-        Me.GroupBox10.Controls.Add(Me.Label4)
+        Me.GroupBox10.Controls.Add(Me.LblToken)
         Me.GroupBox10.Controls.Add(Me.BtnSave)
         Me.GroupBox10.Controls.Add(Me.TxbTask)
-        Me.GroupBox10.Controls.Add(Me.Label2)
+        Me.GroupBox10.Controls.Add(Me.LblInstancia)
         Me.GroupBox10.Controls.Add(Me.TxbSvrSql)
         Me.GroupBox10.Controls.Add(Me.TxbToken)
-        Me.GroupBox10.Controls.Add(Me.Label3)
+        Me.GroupBox10.Controls.Add(Me.LblUri)
         Me.GroupBox10.Controls.Add(Me.TxbUri)
         Me.GroupBox10.Controls.Add(Me.BtnCrear)
         Me.GroupBox10.Location = New System.Drawing.Point(12, 12)
@@ -129,23 +129,23 @@ Partial Class FrmMain
         Me.GroupBox10.TabIndex = 131
         Me.GroupBox10.TabStop = False
         '
-        'Button2
+        'BtnLeerResp
         '
-        Me.Button2.Location = New System.Drawing.Point(9, 125)
-        Me.Button2.Name = "Button2"
-        Me.Button2.Size = New System.Drawing.Size(105, 23)
-        Me.Button2.TabIndex = 46
-        Me.Button2.Text = "leerResp"
-        Me.Button2.UseVisualStyleBackColor = True
+        Me.BtnLeerResp.Location = New System.Drawing.Point(9, 125)
+        Me.BtnLeerResp.Name = "BtnLeerResp"
+        Me.BtnLeerResp.Size = New System.Drawing.Size(105, 23)
+        Me.BtnLeerResp.TabIndex = 46
+        Me.BtnLeerResp.Text = "leerResp"
+        Me.BtnLeerResp.UseVisualStyleBackColor = True
         '
-        'Button1
+        'BtnUltimoFolio
         '
-        Me.Button1.Location = New System.Drawing.Point(120, 125)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(128, 23)
-        Me.Button1.TabIndex = 45
-        Me.Button1.Text = "obtenerUltimoFolio"
-        Me.Button1.UseVisualStyleBackColor = True
+        Me.BtnUltimoFolio.Location = New System.Drawing.Point(120, 125)
+        Me.BtnUltimoFolio.Name = "BtnUltimoFolio"
+        Me.BtnUltimoFolio.Size = New System.Drawing.Size(128, 23)
+        Me.BtnUltimoFolio.TabIndex = 45
+        Me.BtnUltimoFolio.Text = "obtenerUltimoFolio"
+        Me.BtnUltimoFolio.UseVisualStyleBackColor = True
         '
         'ChkTesting
         '
@@ -176,15 +176,15 @@ Partial Class FrmMain
         Me.BtnFormaPago.Text = "Formas de Pago"
         Me.BtnFormaPago.UseVisualStyleBackColor = True
         '
-        'Label5
+        'LblFechaVenta
         '
-        Me.Label5.AutoSize = True
-        Me.Label5.Font = New System.Drawing.Font("Consolas", 11.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.Label5.Location = New System.Drawing.Point(10, 105)
-        Me.Label5.Name = "Label5"
-        Me.Label5.Size = New System.Drawing.Size(104, 18)
-        Me.Label5.TabIndex = 41
-        Me.Label5.Text = "Fecha Venta:"
+        Me.LblFechaVenta.AutoSize = True
+        Me.LblFechaVenta.Font = New System.Drawing.Font("Consolas", 11.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.LblFechaVenta.Location = New System.Drawing.Point(10, 105)
+        Me.LblFechaVenta.Name = "LblFechaVenta"
+        Me.LblFechaVenta.Size = New System.Drawing.Size(104, 18)
+        Me.LblFechaVenta.TabIndex = 41
+        Me.LblFechaVenta.Text = "Fecha Venta:"
         '
         'DtpSale
         '
@@ -252,25 +252,25 @@ Partial Class FrmMain
 
     End Sub
 
-    Friend WithEvents Label2 As Label
+    Friend WithEvents LblInstancia As Label
     Friend WithEvents TxbSvrSql As TextBox
-    Friend WithEvents Label3 As Label
+    Friend WithEvents LblUri As Label
     Friend WithEvents TxbUri As TextBox
-    Friend WithEvents Label4 As Label
+    Friend WithEvents LblToken As Label
     Friend WithEvents TxbToken As TextBox
     Friend WithEvents BtnSave As Button
     Friend WithEvents GroupBox10 As GroupBox
     Friend WithEvents TxbTask As TextBox
     Friend WithEvents BtnCrear As Button
     Friend WithEvents BtnSend As Button
-    Friend WithEvents Label5 As Label
+    Friend WithEvents LblFechaVenta As Label
     Friend WithEvents DtpSale As DateTimePicker
     Friend WithEvents BtnFormaPago As Button
     Friend WithEvents BtnSendFile As Button
     Friend WithEvents OFDList As OpenFileDialog
     Friend WithEvents ChkTesting As CheckBox
-    Friend WithEvents Button1 As Button
-    Friend WithEvents Button2 As Button
+    Friend WithEvents BtnUltimoFolio As Button
+    Friend WithEvents BtnLeerResp As Button
     Friend WithEvents BGWTickets As System.ComponentModel.BackgroundWorker
 
 End Class

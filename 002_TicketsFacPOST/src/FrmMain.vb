@@ -30,8 +30,8 @@ Public Class FrmMain
     Dim dtFechaVenta
 
     Private Sub FrmMain_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        Button1.Visible = False
-        Button2.Visible = False
+        BtnUltimoFolio.Visible = False
+        BtnLeerResp.Visible = False
         VarsSubs.RunningSystem = "Tickets"
         Dim StrCheckIni As String = New [String](String.Empty)
         Dim strCheckDayTic As String = New [String](String.Empty)
@@ -245,7 +245,7 @@ Public Class FrmMain
         SaveIni(False)
     End Sub
 
-    Private Sub Label4_Click(sender As Object, e As EventArgs) Handles Label4.Click
+    Private Sub LblToken_Click(sender As Object, e As EventArgs) Handles LblToken.Click
         TxbToken.UseSystemPasswordChar = Not TxbToken.UseSystemPasswordChar
     End Sub
 
@@ -607,15 +607,15 @@ Public Class FrmMain
 
     End Sub
 
-    Private Sub Label2_DoubleClick(sender As Object, e As EventArgs) Handles Label2.DoubleClick
+    Private Sub LblInstancia_DoubleClick(sender As Object, e As EventArgs) Handles LblInstancia.DoubleClick
         ChkTesting.Visible = True
     End Sub
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
+    Private Sub BtnUltimoFolio_Click(sender As Object, e As EventArgs) Handles BtnUltimoFolio.Click
         TxbTask.Text = ObtenerUltimoFolio()
     End Sub
 
-    Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
+    Private Sub BtnLeerResp_Click(sender As Object, e As EventArgs) Handles BtnLeerResp.Click
         Dim fileName As String = String.Empty
 
         intLeerJson = 2
