@@ -4,18 +4,20 @@ Imports Newtonsoft.Json.JsonConvert
 
 Public Class FrmFormaPago
     ''' <summary>
-    ''' Selection state: a1/a2 come from DGVPlus, b1/b2 from DGVCMetPag, c1 to c4 from DGVFormaPag;
-    ''' an empty string means no row was chosen on that side.
+    ''' The rows chosen on DGVPlus, DGVCMetPag and DGVFormaPag; an empty string means no row was
+    ''' chosen on that side.
     ''' </summary>
-    Dim a1, a2, b1, b2, c1, c2, c3, c4 As String
+    Dim chosenPlu, chosenNoml As String
+    Dim chosenFormaPago, chosenDescripcion As String
+    Dim chosenMappingPlu, chosenMappingNoml, chosenMappingFormaPago, chosenMappingDescripcion As String
 
     Private Sub FrmFormaPago_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ShowCFormaPago()
-        showPlus()
+        ShowPlus()
         ShowFormasPago()
     End Sub
 
-    Sub showPlus()
+    Sub ShowPlus()
         dtTicketsPlu = New DataTable
         Try
             Using Cnn As New SqlConnection(mStrBDPdvConn)
@@ -42,11 +44,10 @@ Public Class FrmFormaPago
     End Sub
 
     Sub ShowCFormaPago()
-        Dim dtCommand As New SQLiteCommand
         strSQLQuery = "SELECT * FROM c_FormaPago order by c_FormaPago"
         dtTicketsc_formapago = New DataTable
         Try
-            Using Cnn As New SQLiteConnection(mStrSQLiteconnstring)
+            Using Cnn As New SQLiteConnection(mStrSQLiteConnString)
                 Dim daadap As New SQLiteDataAdapter(strSQLQuery, Cnn)
                 daadap.Fill(dtTicketsc_formapago)
             End Using
@@ -63,11 +64,10 @@ Public Class FrmFormaPago
     End Sub
 
     Sub ShowFormasPago()
-        Dim dtCommand As New SQLiteCommand
         strSQLQuery = "SELECT * FROM formaspago order by plu asc"
         dtTicketsFormaspago = New DataTable
         Try
-            Using Cnn As New SQLiteConnection(mStrSQLiteconnstring)
+            Using Cnn As New SQLiteConnection(mStrSQLiteConnString)
                 Dim daadap As New SQLiteDataAdapter(strSQLQuery, Cnn)
                 daadap.Fill(dtTicketsFormaspago)
             End Using
@@ -111,13 +111,11 @@ Public Class FrmFormaPago
             dgv.ColumnHeadersDefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
             dgv.ColumnHeadersVisible = True
             'COLOR FILAS
-            Dim lastAppStyle As New DataGridViewCellStyle
-            lastAppStyle.BackColor = Color.GreenYellow
-            Dim lastAppStyle2 As New DataGridViewCellStyle With {
+            Dim alternatingStyle As New DataGridViewCellStyle With {
                 .BackColor = Color.White
             }
             dgv.RowsDefaultCellStyle.BackColor = Color.GreenYellow
-            dgv.AlternatingRowsDefaultCellStyle = lastAppStyle2
+            dgv.AlternatingRowsDefaultCellStyle = alternatingStyle
             'OCULTAR Y RENOMBRAR CX
             For Each col As DataGridViewColumn In dgv.Columns
                 If col.Name.ToLower = "cve" Then
@@ -141,23 +139,23 @@ Public Class FrmFormaPago
         Try
             ' Both a product and a catalog entry must be chosen; the name and description may
             ' still be empty.
-            If (String.IsNullOrEmpty(a1) Or String.IsNullOrEmpty(b1)) Then Exit Sub
+            If (String.IsNullOrEmpty(chosenPlu) Or String.IsNullOrEmpty(chosenFormaPago)) Then Exit Sub
             ' Values are positional, so formasPago must keep the column order plu, noml,
             ' formaPago, descripcion. A row is replaced only when a unique constraint conflicts;
             ' otherwise a new row is added.
             strSQLQuery = "INSERT OR REPLACE INTO formasPago VALUES (@plu, @noml, @formaPago, @descripcion)"
-            Using Cnn As New SQLiteConnection(mStrSQLiteconnstring)
+            Using Cnn As New SQLiteConnection(mStrSQLiteConnString)
                 Using cmd As New SQLiteCommand(strSQLQuery, Cnn)
                     Cnn.Open()
                     cmd.CommandType = CommandType.Text
                     cmd.Parameters.Add("@plu", DbType.String)
-                    cmd.Parameters("@plu").Value = a1
+                    cmd.Parameters("@plu").Value = chosenPlu
                     cmd.Parameters.Add("@noml", DbType.String)
-                    cmd.Parameters("@noml").Value = a2
+                    cmd.Parameters("@noml").Value = chosenNoml
                     cmd.Parameters.Add("@formaPago", DbType.String)
-                    cmd.Parameters("@formaPago").Value = b1
+                    cmd.Parameters("@formaPago").Value = chosenFormaPago
                     cmd.Parameters.Add("@descripcion", DbType.String)
-                    cmd.Parameters("@descripcion").Value = b2
+                    cmd.Parameters("@descripcion").Value = chosenDescripcion
                     cmd.ExecuteNonQuery()
                     cmd.Parameters.Clear()
                     Cnn.Close()
@@ -172,60 +170,60 @@ Public Class FrmFormaPago
     End Sub
 
     Private Sub DGVPlus_RowEnter(sender As Object, e As DataGridViewCellEventArgs) Handles DGVPlus.RowEnter
-        a1 = String.Empty
-        a2 = String.Empty
+        chosenPlu = String.Empty
+        chosenNoml = String.Empty
         ' While ClearSelection leaves no selected row, a row made current by binding stays unchosen;
         ' a click or key on the focused grid chooses it, as RowEnter comes before the selection.
         If DGVPlus.SelectedRows.Count = 0 AndAlso Not DGVPlus.Focused Then Exit Sub
         If Not e.RowIndex >= 0 Then Exit Sub
-        a1 = DGVPlus.Rows(e.RowIndex).Cells(0).Value
-        a2 = DGVPlus.Rows(e.RowIndex).Cells(1).Value
+        chosenPlu = DGVPlus.Rows(e.RowIndex).Cells(0).Value
+        chosenNoml = DGVPlus.Rows(e.RowIndex).Cells(1).Value
     End Sub
 
     Private Sub DGVCMetPag_RowEnter(sender As Object, e As DataGridViewCellEventArgs) Handles DGVCMetPag.RowEnter
-        b1 = String.Empty
-        b2 = String.Empty
+        chosenFormaPago = String.Empty
+        chosenDescripcion = String.Empty
         If DGVCMetPag.SelectedRows.Count = 0 AndAlso Not DGVCMetPag.Focused Then Exit Sub
         If Not e.RowIndex >= 0 Then Exit Sub
         ' SELECT * is used, so code and description are taken as the first two columns of
         ' c_FormaPago.
-        b1 = DGVCMetPag.Rows(e.RowIndex).Cells(0).Value
-        b2 = DGVCMetPag.Rows(e.RowIndex).Cells(1).Value
+        chosenFormaPago = DGVCMetPag.Rows(e.RowIndex).Cells(0).Value
+        chosenDescripcion = DGVCMetPag.Rows(e.RowIndex).Cells(1).Value
     End Sub
 
     Private Sub DGVFormaPag_RowEnter(sender As Object, e As DataGridViewCellEventArgs) Handles DGVFormaPag.RowEnter
-        c1 = String.Empty
-        c2 = String.Empty
-        c3 = String.Empty
-        c4 = String.Empty
+        chosenMappingPlu = String.Empty
+        chosenMappingNoml = String.Empty
+        chosenMappingFormaPago = String.Empty
+        chosenMappingDescripcion = String.Empty
         If DGVFormaPag.SelectedRows.Count = 0 AndAlso Not DGVFormaPag.Focused Then Exit Sub
         If Not e.RowIndex >= 0 Then Exit Sub
         ' Cell order follows the formaspago column order used by the insert.
-        c1 = DGVFormaPag.Rows(e.RowIndex).Cells(0).Value
-        c2 = DGVFormaPag.Rows(e.RowIndex).Cells(1).Value
-        c3 = DGVFormaPag.Rows(e.RowIndex).Cells(2).Value
-        c4 = DGVFormaPag.Rows(e.RowIndex).Cells(3).Value
+        chosenMappingPlu = DGVFormaPag.Rows(e.RowIndex).Cells(0).Value
+        chosenMappingNoml = DGVFormaPag.Rows(e.RowIndex).Cells(1).Value
+        chosenMappingFormaPago = DGVFormaPag.Rows(e.RowIndex).Cells(2).Value
+        chosenMappingDescripcion = DGVFormaPag.Rows(e.RowIndex).Cells(3).Value
     End Sub
 
     Private Sub BtnDelete_Click(sender As Object, e As EventArgs) Handles BtnDelete.Click
         Try
-            If String.IsNullOrEmpty(c1) Then Exit Sub
+            If String.IsNullOrEmpty(chosenMappingPlu) Then Exit Sub
             ' Removes every mapping with this plu, not just the selected row.
             strSQLQuery = "DELETE FROM formasPago WHERE plu = @plu"
-            Using Cnn As New SQLiteConnection(mStrSQLiteconnstring)
+            Using Cnn As New SQLiteConnection(mStrSQLiteConnString)
                 Using cmd As New SQLiteCommand(strSQLQuery, Cnn)
                     Cnn.Open()
                     cmd.CommandType = CommandType.Text
                     cmd.Parameters.Add("@plu", DbType.String)
-                    cmd.Parameters("@plu").Value = c1
+                    cmd.Parameters("@plu").Value = chosenMappingPlu
                     cmd.ExecuteNonQuery()
                     cmd.Parameters.Clear()
                     Cnn.Close()
                     ' Cleared so a second click does nothing until another mapping row is entered.
-                    c1 = String.Empty
-                    c2 = String.Empty
-                    c3 = String.Empty
-                    c4 = String.Empty
+                    chosenMappingPlu = String.Empty
+                    chosenMappingNoml = String.Empty
+                    chosenMappingFormaPago = String.Empty
+                    chosenMappingDescripcion = String.Empty
                     ShowFormasPago()
                 End Using
             End Using
@@ -250,7 +248,7 @@ Public Class FrmFormaPago
         ClearSelection()
     End Sub
     ''' <summary>
-    ''' Clears all three grids but not the stored a/b/c values, so after a refresh the last chosen
+    ''' Clears all three grids but not the stored chosen values, so after a refresh the last chosen
     ''' codes stay in force even though no row is highlighted.
     ''' </summary>
     Sub ClearSelection()
