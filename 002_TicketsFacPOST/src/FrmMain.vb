@@ -33,8 +33,8 @@ Public Class FrmMain
         BtnUltimoFolio.Visible = False
         BtnLeerResp.Visible = False
         VarsSubs.RunningSystem = "Tickets"
-        Dim StrCheckIni As String = New [String](String.Empty)
-        Dim strCheckDayTic As String = New [String](String.Empty)
+        Dim StrCheckIni As String = String.Empty
+        Dim strCheckDayTic As String = String.Empty
         TxbTask.Clear()
         DtpSale.MaxDate = DateTime.Now
         DtpSale.Value = DateTime.Now.AddDays(-1)
@@ -72,10 +72,9 @@ Public Class FrmMain
     Function List_task() As String
         Dim tsk As String = String.Empty
         Try
-            Dim Taskname As String = strNombreTarea
             Dim taskFolder As TaskFolder = ts.GetFolder("\")
             For Each Task In taskFolder.Tasks
-                If Task.Name.ToString = Taskname Then
+                If Task.Name.ToString = strNombreTarea Then
                     tsk = "Datos de tarea programada: ( " + Task.Definition.Triggers.Item(0).ToString + " )"
                     Exit For
                 Else
@@ -96,7 +95,6 @@ Public Class FrmMain
         horario = manana.ToString("yyyy-MM-dd") + " " + "07:00"
 
         Try
-            Dim Taskname As String = strNombreTarea
             Dim td As TaskDefinition = ts.NewTask()
             Dim strFileToExec As String = System.Reflection.Assembly.GetExecutingAssembly.Location
             td.RegistrationInfo.Description = "Generacion y envio de tickets."
@@ -109,7 +107,7 @@ Public Class FrmMain
             td.Settings.StartWhenAvailable = True
             td.Settings.AllowDemandStart = True
             td.Principal.RunLevel = TaskRunLevel.Highest
-            ts.RootFolder.RegisterTaskDefinition(Taskname, td)
+            ts.RootFolder.RegisterTaskDefinition(strNombreTarea, td)
         Catch ex As Exception
             MsgBox(ex.Message + horario)
         End Try
@@ -132,14 +130,14 @@ Public Class FrmMain
     End Sub
 
     Public Sub SendFile(Optional fecha As String = "today")
-        Dim timestamp As String = DateTime.Now.ToString("yyMMddHHmmss")
+        Dim fileId As String
         Dim strubicacion As String
         'generar un json con los datos de los tickets
-        timestamp = Guid.NewGuid().ToString().Split("-")(4)
+        fileId = Guid.NewGuid().ToString().Split("-")(4)
         If fecha <> "today" Then
-            strubicacion = mPathAppDocs + "Data" + "\" + "tickets_" + fecha + "_" + timestamp + ".json"
+            strubicacion = mPathAppDocs + "Data" + "\" + "tickets_" + fecha + "_" + fileId + ".json"
         Else
-            strubicacion = mPathAppDocs + "Data" + "\" + "tickets_" + timestamp + ".json"
+            strubicacion = mPathAppDocs + "Data" + "\" + "tickets_" + fileId + ".json"
         End If
 
         TxbTask.Clear()
@@ -229,8 +227,8 @@ Public Class FrmMain
 
         mBolDebug = ChkTesting.CheckState
 
-        Dim StrCheckIni As String = New [String](String.Empty)
-        Dim StrCheckReadIni As String = New [String](String.Empty)
+        Dim StrCheckIni As String = String.Empty
+        Dim StrCheckReadIni As String = String.Empty
 
         If SaveIniFile(mPathINIFile) Then
             StrCheckIni = DateTime.Now.ToString("yyyy/MM/dd HH:mm:ss") & " - " & "Datos grabados correctamente."
@@ -257,12 +255,10 @@ Public Class FrmMain
     End Sub
 
     Private Sub BtnSendFile_Click(sender As Object, e As EventArgs) Handles BtnSendFile.Click
-        Dim fileName As String = String.Empty
-
         intLeerJson = 1
 
         OFDList.InitialDirectory = mPathAppDocs + "Data"
-        OFDList.FileName = fileName
+        OFDList.FileName = String.Empty
         OFDList.Filter = "json files (*.json)|*.json"
 
 
@@ -307,21 +303,20 @@ Public Class FrmMain
 
                 'Eliminar los folios ya facturados
                 Dim tbfoliosfacturados As DataTable = GetFoliosFacturados(fechaventa)
-                Dim GetFolTable As New DataTable
-                GetFolTable = tbtickets_new.Clone
+                Dim tbticketsporenviar As DataTable = tbtickets_new.Clone
                 For Each row As DataRow In tbtickets_new.Rows
                         Dim folsent As Integer = row("folio")
                         If (Not bolAuto OrElse folsent > vUltimoFolioEnviado) Then
                             Dim dv = New DataView(tbfoliosfacturados, "folio = " & folsent, Nothing, DataViewRowState.CurrentRows)
                             Dim dt = dv.ToTable
                             If dt.Rows.Count <= 0 Then
-                                GetFolTable.ImportRow(row)
+                                tbticketsporenviar.ImportRow(row)
                             End If
                         End If
                 Next
 
                 'convertir el newtable a json
-                jsonToSend = JsonConvert.SerializeObject(GetFolTable)
+                jsonToSend = JsonConvert.SerializeObject(tbticketsporenviar)
                 tbtickets_new = JsonConvert.DeserializeObject(Of DataTable)(jsonToSend)
 
                 'Obtener datos para la informacion en sqllite
@@ -350,8 +345,7 @@ Public Class FrmMain
 
                 Try
                     Dim filepath As String = Path.GetDirectoryName(filename)
-                    Dim filenameapose As String = Path.GetFileNameWithoutExtension(filename)
-                    filename = filepath & "\" & filenameapose & "_sent" & ".json"
+                    filename = filepath & "\" & filenameNoExt & "_sent" & ".json"
                     File.WriteAllText(filename, jsonToSend, System.Text.Encoding.UTF8)
                 Catch ex As Exception
                     WriteActivityLog(System.Reflection.MethodBase.GetCurrentMethod.Name.ToString(), 2, ex)
@@ -372,7 +366,6 @@ Public Class FrmMain
                     strtoken = mStrTokenTicketsTesting
                 End If
 
-                Dim ls_HttpJsonMessage As String
                 Dim client As New HttpClient()
                 client.DefaultRequestHeaders.Accept.Clear()
                 client.Timeout = New TimeSpan(0, 0, timeout)
@@ -382,10 +375,9 @@ Public Class FrmMain
                 Dim response As Net.Http.HttpResponseMessage = client.PostAsync(New Uri(mStrUriInsertarFactura), contenido).Result
 
                 Dim ls_HttpJsonStatus As String = CInt(response.StatusCode)
-                ls_HttpJsonMessage = response.StatusCode.ToString()
 
-                Dim status As String = String.Empty
-                Dim Msg As String = String.Empty
+                Dim jsonDetalles As String = String.Empty
+                Dim jsonFactura As String = String.Empty
 
                 Dim TableFacturnew As New DataTable
 
@@ -396,15 +388,15 @@ Public Class FrmMain
                 Dim strJson As String
 
                 If response.IsSuccessStatusCode Then
-                    strJson = CObj(response.Content.ReadAsStringAsync()).result
+                    strJson = response.Content.ReadAsStringAsync().Result
 
                     outputText = "POSTED " + filename + ", " + byteCount.ToString + " bytes."
 
                     Dim deserializedresponse As PdvOrders_Structures.ResponseInsertarFacturaCyvelix = JsonConvert.DeserializeObject(Of PdvOrders_Structures.ResponseInsertarFacturaCyvelix)(strJson)
 
                     strtoken_old = deserializedresponse.messages.token
-                    Msg = JsonConvert.SerializeObject(deserializedresponse.messages.data.factura)
-                    status = JsonConvert.SerializeObject(deserializedresponse.messages.data.detalles)
+                    jsonFactura = JsonConvert.SerializeObject(deserializedresponse.messages.data.factura)
+                    jsonDetalles = JsonConvert.SerializeObject(deserializedresponse.messages.data.detalles)
 
                     WriteActivityLog(outputText, 0, Nothing)
                 Else
@@ -445,8 +437,8 @@ Public Class FrmMain
                 Dim ultimoFolioFact As Integer = 0
                 Dim totalFoliosFact As Integer = 0
 
-                If Not String.IsNullOrEmpty(Msg) Then
-                    TableFactura = JsonConvert.DeserializeObject(Of DataTable)(Msg)
+                If Not String.IsNullOrEmpty(jsonFactura) Then
+                    TableFactura = JsonConvert.DeserializeObject(Of DataTable)(jsonFactura)
                     TableFacturnew = TableFactura.Clone
                     If TableFacturnew.Columns.Count > 0 Then
                         TableFacturnew.Columns(0).DataType = GetType(Integer)
@@ -456,8 +448,8 @@ Public Class FrmMain
                     Next
                 End If
 
-                If Not String.IsNullOrEmpty(status) Then
-                    DetallesTable = JsonConvert.DeserializeObject(Of DataTable)(status)
+                If Not String.IsNullOrEmpty(jsonDetalles) Then
+                    DetallesTable = JsonConvert.DeserializeObject(Of DataTable)(jsonDetalles)
                     TableFacDetail = DetallesTable.Clone
                     If TableFacDetail.Columns.Count > 0 Then
                         TableFacDetail.Columns(0).DataType = GetType(Integer)
@@ -539,13 +531,10 @@ Public Class FrmMain
                 WriteActivityLog("Obteniendo ultimo folio...", 0, Nothing)
                 Dim response As Net.Http.HttpResponseMessage = client.PostAsync(New Uri(methodUri), Nothing).Result
 
-                Dim ls_HttpJsonStatus As String = CInt(response.StatusCode)
-                Dim ls_HttpJsonMessage As String = response.StatusCode.ToString()
-
                 Dim strJson As String
 
                 If response.IsSuccessStatusCode Then
-                    strJson = CObj(response.Content.ReadAsStringAsync()).result
+                    strJson = response.Content.ReadAsStringAsync().Result
 
                     Dim deserializedresponse As PdvOrders_Structures.ResponseUltimoFolioCyvelix = JsonConvert.DeserializeObject(Of PdvOrders_Structures.ResponseUltimoFolioCyvelix)(strJson)
 
@@ -616,14 +605,12 @@ Public Class FrmMain
     End Sub
 
     Private Sub BtnLeerResp_Click(sender As Object, e As EventArgs) Handles BtnLeerResp.Click
-        Dim fileName As String = String.Empty
-
         intLeerJson = 2
         stepj = 1
 
         OFDList.Title = "Selecciona json enviado:"
         OFDList.InitialDirectory = mPathAppDocs + "Data"
-        OFDList.FileName = fileName
+        OFDList.FileName = String.Empty
         OFDList.Filter = "json files (*.json)|*.json"
 
 
@@ -693,8 +680,8 @@ Public Class FrmMain
                 Dim DeserializedResponse As PdvOrders_Structures.ResponseInsertarFacturaCyvelix = JsonConvert.DeserializeObject(Of PdvOrders_Structures.ResponseInsertarFacturaCyvelix)(strJson)
 
                 Dim ls_HttpJsonStatus As Integer = DeserializedResponse.status
-                Dim Msg As String = JsonConvert.SerializeObject(DeserializedResponse.messages.data.factura)
-                Dim status As String = JsonConvert.SerializeObject(DeserializedResponse.messages.data.detalles)
+                Dim jsonFactura As String = JsonConvert.SerializeObject(DeserializedResponse.messages.data.factura)
+                Dim jsonDetalles As String = JsonConvert.SerializeObject(DeserializedResponse.messages.data.detalles)
 
                 Dim TableFacturnew As New DataTable
                 Dim TableFactura As New DataTable
@@ -710,8 +697,8 @@ Public Class FrmMain
 
                 Dim strtoken = DeserializedResponse.messages.token
 
-                If Not String.IsNullOrEmpty(Msg) Then
-                    TableFactura = JsonConvert.DeserializeObject(Of DataTable)(Msg)
+                If Not String.IsNullOrEmpty(jsonFactura) Then
+                    TableFactura = JsonConvert.DeserializeObject(Of DataTable)(jsonFactura)
                     TableFacturnew = TableFactura.Clone
                     If TableFacturnew.Columns.Count > 0 Then
                         TableFacturnew.Columns(0).DataType = GetType(Integer)
@@ -721,8 +708,8 @@ Public Class FrmMain
                     Next
                 End If
 
-                If Not String.IsNullOrEmpty(status) Then
-                    DetallesTable = JsonConvert.DeserializeObject(Of DataTable)(status)
+                If Not String.IsNullOrEmpty(jsonDetalles) Then
+                    DetallesTable = JsonConvert.DeserializeObject(Of DataTable)(jsonDetalles)
                     TableFacDetail = DetallesTable.Clone
                     If TableFacDetail.Columns.Count > 0 Then
                         TableFacDetail.Columns(0).DataType = GetType(Integer)
